@@ -1,0 +1,61 @@
+Module Module1
+    Public MyComputerRegistry As New RegistreInak
+    Sub Main()
+        Dim X As String = ""
+        ' /restart skips compaction and only starts the client after a short pause.
+        If Command() = "/restart" Then
+            System.Threading.Thread.Sleep(1200)
+            GoTo HereApli
+        End If
+        ' An /auto argument reaches the client as /autoXX.
+        If Command() = "/auto" Then
+            X = "/autoXX"
+        End If
+        Dim LocaldpPath As String = ""
+        Dim Targrt As String = ""
+        Dim LocalDpName As String = ""
+        LocaldpPath = MyComputerRegistry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\TDCS\ClientSettings", "LocalDB", "C:\TDCServer\IO\tdcs.mdb")
+        ' Without the database the helper exits and does not start the client.
+        If My.Computer.FileSystem.FileExists(LocaldpPath) = False Then GoTo TheEnd
+        Targrt = My.Computer.FileSystem.GetParentPath(LocaldpPath)
+        LocalDpName = "newTdcs.mdb"
+        '----------------Optimalisation-DB---------
+        Dim jro As New JRO.JetEngine
+        Console.WriteLine(LocaldpPath)
+        Console.WriteLine(LocalDpName)
+        Console.WriteLine("Please Wait a moment.......................")
+        Try
+            ' JRO CompactDatabase fails if the destination already exists, so any leftover copy is
+            ' removed first.
+            If My.Computer.FileSystem.FileExists(Targrt & "\" & LocalDpName) Then My.Computer.FileSystem.DeleteFile(Targrt & "\" & LocalDpName)
+            System.Threading.Thread.Sleep(1200)
+            Try
+                jro.CompactDatabase("Provider=Microsoft.Jet.OLEDB.4.0;Jet OLEDB:Database Password=YOUR_DB_PASSWORD;Data Source=" & LocaldpPath, "Provider=Microsoft.Jet.OLEDB.4.0;Jet OLEDB:Database Password=YOUR_DB_PASSWORD;Data Source=" & Targrt & "\" & LocalDpName & ";Jet OLEDB:Engine Type=5")
+            Catch ex As Exception
+                ' If compaction fails, the original database stays in place and the client still
+                ' starts.
+                GoTo HereApli
+            End Try
+            System.Threading.Thread.Sleep(1200)
+            Try
+                ' The original is replaced only if a compacted copy was written. Move errors are
+                ' ignored.
+                If My.Computer.FileSystem.FileExists(Targrt & "\" & LocalDpName) Then My.Computer.FileSystem.MoveFile(Targrt & "\" & LocalDpName, LocaldpPath, True)
+            Catch ex As Exception
+            End Try
+
+        Catch ex As Exception
+
+        End Try
+        Console.WriteLine("F I N I S H ....................")
+HereApli:
+        Dim pathExe As String = My.Application.Info.DirectoryPath & "\TDCSclient.exe"
+        If My.Computer.FileSystem.FileExists(pathExe) = False Then GoTo Skoncit
+        If X <> "" Then pathExe = pathExe & " " & X
+        Shell(pathExe, AppWinStyle.NormalFocus)
+TheEnd:
+        Exit Sub
+Skoncit:
+    End Sub
+
+End Module
