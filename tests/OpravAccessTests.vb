@@ -43,19 +43,40 @@ Public Class OpravAccessTests
         Assert.Equal(JetDatabase, File.ReadAllBytes(DatabasePath))
         Assert.False(File.Exists(LeftoverPath))
         Assert.Contains("F I N I S H", output)
+        Assert.Contains("TDCSclient started with []", output)
     End Sub
 
     <Fact>
-    Public Sub MissingDatabaseExitsWithoutCompacting()
-        Assert.DoesNotContain("Please Wait", Run(Nothing, ""))
+    Public Sub AutoCompactsAndHandsTheClientAutoXX()
+        Dim output As String = Run(JetDatabase, "/auto")
+        Assert.False(File.Exists(LeftoverPath))
+        Assert.Contains("F I N I S H", output)
+        Assert.Contains("TDCSclient started with [/autoXX]", output)
     End Sub
 
     <Fact>
-    Public Sub FailedCompactionKeepsTheOriginal()
+    Public Sub RestartOnlyStartsTheClient()
+        Dim output As String = Run(JetDatabase, "/restart")
+        Assert.Equal("leftover", File.ReadAllText(LeftoverPath))
+        Assert.DoesNotContain("Please Wait", output)
+        Assert.Contains("TDCSclient started with []", output)
+    End Sub
+
+    <Fact>
+    Public Sub MissingDatabaseExitsWithoutCompactingOrStartingTheClient()
+        Dim output As String = Run(Nothing, "")
+        Assert.DoesNotContain("Please Wait", output)
+        Assert.DoesNotContain("TDCSclient started", output)
+    End Sub
+
+    <Fact>
+    Public Sub FailedCompactionKeepsTheOriginalAndStartsTheClient()
         Dim notJet As Byte() = Encoding.ASCII.GetBytes("no Jet header in this file")
-        Assert.DoesNotContain("F I N I S H", Run(notJet, ""))
+        Dim output As String = Run(notJet, "")
         Assert.Equal(notJet, File.ReadAllBytes(DatabasePath))
         Assert.False(File.Exists(LeftoverPath))
+        Assert.DoesNotContain("F I N I S H", output)
+        Assert.Contains("TDCSclient started with []", output)
     End Sub
 
     <Fact>
