@@ -51,8 +51,8 @@ Module Module1
 HereApli:
         Dim pathExe As String = My.Application.Info.DirectoryPath & "\TDCSclient.exe"
         If My.Computer.FileSystem.FileExists(pathExe) = False Then GoTo Skoncit
-        If X <> "" Then pathExe = pathExe & " " & X
-        Shell(pathExe, AppWinStyle.NormalFocus)
+        If X <> "" Then X = " " & X
+        Shell("""" & pathExe & """" & X, AppWinStyle.NormalFocus)
 TheEnd:
         Exit Sub
 Skoncit:
