@@ -1,7 +1,7 @@
 Module Module1
     Public MyComputerRegistry As New RegistreInak
     Sub Main()
-        Dim X As String = ""
+        Dim ClientArgument As String = ""
         ' /restart skips compaction and only starts the client after a short pause.
         If Command() = "/restart" Then
             System.Threading.Thread.Sleep(1200)
@@ -9,7 +9,7 @@ Module Module1
         End If
         ' An /auto argument reaches the client as /autoXX.
         If Command() = "/auto" Then
-            X = "/autoXX"
+            ClientArgument = "/autoXX"
         End If
         Dim LocaldpPath As String = ""
         Dim Targrt As String = ""
@@ -51,8 +51,8 @@ Module Module1
 HereApli:
         Dim pathExe As String = My.Application.Info.DirectoryPath & "\TDCSclient.exe"
         If My.Computer.FileSystem.FileExists(pathExe) = False Then GoTo Skoncit
-        If X <> "" Then X = " " & X
-        Shell("""" & pathExe & """" & X, AppWinStyle.NormalFocus)
+        If ClientArgument <> "" Then ClientArgument = " " & ClientArgument
+        Shell("""" & pathExe & """" & ClientArgument, AppWinStyle.NormalFocus)
 TheEnd:
         Exit Sub
 Skoncit:
