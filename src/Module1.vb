@@ -12,12 +12,12 @@ Module Module1
             ClientArgument = "/autoXX"
         End If
         Dim LocaldpPath As String = ""
-        Dim Targrt As String = ""
+        Dim TargetFolder As String = ""
         Dim LocalDpName As String = ""
         LocaldpPath = MyComputerRegistry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\TDCS\ClientSettings", "LocalDB", "C:\TDCServer\IO\tdcs.mdb")
         ' Without the database the helper exits and does not start the client.
         If My.Computer.FileSystem.FileExists(LocaldpPath) = False Then GoTo TheEnd
-        Targrt = My.Computer.FileSystem.GetParentPath(LocaldpPath)
+        TargetFolder = My.Computer.FileSystem.GetParentPath(LocaldpPath)
         LocalDpName = "newTdcs.mdb"
         '----------------Optimalisation-DB---------
         Dim jro As New JRO.JetEngine
@@ -27,10 +27,10 @@ Module Module1
         Try
             ' JRO CompactDatabase fails if the destination already exists, so any leftover copy is
             ' removed first.
-            If My.Computer.FileSystem.FileExists(Targrt & "\" & LocalDpName) Then My.Computer.FileSystem.DeleteFile(Targrt & "\" & LocalDpName)
+            If My.Computer.FileSystem.FileExists(TargetFolder & "\" & LocalDpName) Then My.Computer.FileSystem.DeleteFile(TargetFolder & "\" & LocalDpName)
             System.Threading.Thread.Sleep(1200)
             Try
-                jro.CompactDatabase("Provider=Microsoft.Jet.OLEDB.4.0;Jet OLEDB:Database Password=YOUR_DB_PASSWORD;Data Source=" & LocaldpPath, "Provider=Microsoft.Jet.OLEDB.4.0;Jet OLEDB:Database Password=YOUR_DB_PASSWORD;Data Source=" & Targrt & "\" & LocalDpName & ";Jet OLEDB:Engine Type=5")
+                jro.CompactDatabase("Provider=Microsoft.Jet.OLEDB.4.0;Jet OLEDB:Database Password=YOUR_DB_PASSWORD;Data Source=" & LocaldpPath, "Provider=Microsoft.Jet.OLEDB.4.0;Jet OLEDB:Database Password=YOUR_DB_PASSWORD;Data Source=" & TargetFolder & "\" & LocalDpName & ";Jet OLEDB:Engine Type=5")
             Catch ex As Exception
                 ' If compaction fails, the original database stays in place and the client still
                 ' starts.
@@ -40,7 +40,7 @@ Module Module1
             Try
                 ' The original is replaced only if a compacted copy was written. Move errors are
                 ' ignored.
-                If My.Computer.FileSystem.FileExists(Targrt & "\" & LocalDpName) Then My.Computer.FileSystem.MoveFile(Targrt & "\" & LocalDpName, LocaldpPath, True)
+                If My.Computer.FileSystem.FileExists(TargetFolder & "\" & LocalDpName) Then My.Computer.FileSystem.MoveFile(TargetFolder & "\" & LocalDpName, LocaldpPath, True)
             Catch ex As Exception
             End Try
 
